@@ -34,6 +34,7 @@ Public Class ProxyManager
         End Get
         Set(ByVal value As eProxyType)
             _Type = value
+            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("Type"))
         End Set
     End Property
 
@@ -47,6 +48,7 @@ Public Class ProxyManager
         End Get
         Set(ByVal value As String)
             _Address = value
+            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("Address"))
         End Set
     End Property
 
@@ -57,6 +59,7 @@ Public Class ProxyManager
         End Get
         Set(ByVal value As Integer)
             _Port = value
+            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("Port"))
         End Set
     End Property
 
@@ -67,6 +70,7 @@ Public Class ProxyManager
         End Get
         Set(ByVal value As Boolean)
             _NeedCredentials = value
+            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("NeedCredentials"))
         End Set
     End Property
 
@@ -77,6 +81,7 @@ Public Class ProxyManager
         End Get
         Set(ByVal value As String)
             _Login = value
+            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("Login"))
         End Set
     End Property
 
@@ -87,6 +92,7 @@ Public Class ProxyManager
         End Get
         Set(ByVal value As String)
             _Password = value
+            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("Password"))
         End Set
     End Property
 
@@ -97,6 +103,7 @@ Public Class ProxyManager
         End Get
         Set(ByVal value As String)
             _LastTestResult = value
+            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs("LastTestResult"))
         End Set
     End Property
 

@@ -52,4 +52,22 @@ Public Class IniProxyTests
         Assert.Equal("", pm.Login)
     End Sub
 
+    <Fact>
+    Public Sub PropertyChangedTellsWhatLoadFromIniAndTestProxySet()
+        Dim stub As New ProxyStub.ProxyStub(0)
+        Try
+            File.WriteAllLines(strIni, {"[Options]", "UpdProxy=Y", "UpdProxyIP=127.0.0.1", "UpdProxyPort=" & stub.Port})
+            Dim names As New List(Of String)
+            Dim pm As New ProxyManager
+            AddHandler pm.PropertyChanged, Sub(sender, e) names.Add(e.PropertyName)
+            Assert.True(pm.LoadFromIni())
+            Assert.Equal({"Type", "Address", "Port"}, names.Take(3))
+            names.Clear()
+            Assert.True(pm.TestProxy())
+            Assert.Contains("LastTestResult", names)
+        Finally
+            stub.Stop()
+        End Try
+    End Sub
+
 End Class
