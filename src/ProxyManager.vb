@@ -228,7 +228,13 @@ Public Class ProxyManager
             req.Method = "GET"
             req.Proxy = Me.GetProxy()
 
-            Dim resp As HttpWebResponse = req.GetResponse
+            Dim resp As HttpWebResponse
+            Try
+                resp = req.GetResponse
+            Catch wex As WebException When wex.Response IsNot Nothing
+                ' GetResponse throws on any status but 2xx; its response still goes to the checks below
+                resp = wex.Response
+            End Try
 
             If resp.StatusCode <> HttpStatusCode.OK Then
                 ret = False

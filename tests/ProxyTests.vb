@@ -38,7 +38,7 @@ Public Class ProxyTests
 
             pm.Password = "wrong"
             Assert.False(pm.TestProxy())
-            Assert.Contains("407", pm.LastTestResult)
+            Assert.Equal("Le credenziali di accesso specificate non sono valide!", pm.LastTestResult)
         Finally
             stub.Stop()
         End Try
