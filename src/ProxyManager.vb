@@ -165,7 +165,7 @@ Public Class ProxyManager
             End Select
             Me.Address = IniGet(INI_FILE, INI_OPTS, "UpdProxyIP", Me.Address)
             ' CInt throws on non-numeric text. The Catch then leaves Login, Password and
-            ' NeedCredentials at their defaults, because they are read afterwards.
+            ' NeedCredentials as they were, because they are read afterwards.
             Me.Port = CInt(IniGet(INI_FILE, INI_OPTS, "UpdProxyPort", Me.Port.ToString))
             Me.Login = IniGet(INI_FILE, INI_OPTS, "UpdProxyLogin", "")
             Me.Password = IniGet(INI_FILE, INI_OPTS, "UpdProxyPW", "")
@@ -185,9 +185,9 @@ Public Class ProxyManager
 
         Try
             'scrivo nel file .ini la configurazione di PROXY e CREDENTIALS
+            ' Keys are written in order. If a later IniSet throws, the earlier keys stay
+            ' written and the method returns False.
             Select Case Me.Type
-                ' Keys are written in order. If a later IniSet throws, the earlier keys stay
-                ' written and the method returns False.
                 Case eProxyType.eNoProxy : IniSet(INI_FILE, INI_OPTS, "UpdProxy", "N")
                 Case eProxyType.eSystemProxy : IniSet(INI_FILE, INI_OPTS, "UpdProxy", "A")
                 Case eProxyType.eUserProxy : IniSet(INI_FILE, INI_OPTS, "UpdProxy", "Y")
